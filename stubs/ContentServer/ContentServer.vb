@@ -83,9 +83,6 @@ Public Class ContentServer
             Throw New ArgumentException("An authentication token is required.")
         End If
         Dim name As String = action.Substring(action.LastIndexOf("/"c) + 1)
-        If name <> operation.LocalName Then
-            Throw New ArgumentException("Unknown SOAPAction: " & action)
-        End If
         Dim result As String
         Select Case name
             Case "UploadContent"
