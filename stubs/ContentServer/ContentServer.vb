@@ -97,10 +97,11 @@ Public Class ContentServer
                 Console.WriteLine("Uploaded {0}: {1}, {2} bytes", result, item.FileName, item.Contents.Length)
             Case "DownloadContent"
                 Dim id As String = Child(operation, "contextID").InnerText
-                If Not Me.Stored.ContainsKey(id) Then
+                Dim item As StoredContent = Nothing
+                If Not Me.Stored.TryGetValue(id, item) Then
                     Throw New ArgumentException("No content has the id " & id & ".")
                 End If
-                result = Convert.ToBase64String(Me.Stored(id).Contents)
+                result = Convert.ToBase64String(item.Contents)
             Case Else
                 Throw New ArgumentException("Unknown SOAPAction: " & action)
         End Select
